@@ -4,8 +4,6 @@
 ' keeps a real array of its vertices; the device accepts every call and draws nothing, so the
 ' viewer window stays blank. No device is lost here, so DeviceReset and Created are never raised.
 
-Imports System.Drawing
-
 Namespace Microsoft.DirectX
 
     Public Class DirectXException

@@ -1,7 +1,3 @@
-Imports System.Reflection
-Imports Microsoft.DirectX.Direct3D
-Imports Plan_3D.viewerdirect3d
-
 ''' <summary>
 ''' Drives the program as a user would: the main form is the default instance that the viewer reads,
 ''' and mouse and key events go through the forms' own On... methods, which raise their handlers.
@@ -15,6 +11,13 @@ Module Outils
         Dim f As Plan_3D.Form1 = Plan_3D.My.MyProject.Forms.Form1
         f.Show()
         Application.DoEvents()
+        Return f
+    End Function
+
+    ''' <summary>A new main form on which the user chose a part from the menu.</summary>
+    Function Piece(ByVal menu As Func(Of Plan_3D.Form1, ToolStripMenuItem)) As Plan_3D.Form1
+        Dim f As Plan_3D.Form1 = Principale()
+        menu(f).PerformClick()
         Return f
     End Function
 
@@ -51,7 +54,7 @@ Module Outils
     End Function
 
     ''' <summary>A viewer whose device and vertex buffer are made from the main form's state.</summary>
-    Function Visionneuse() As visionneuse
+    Function NouvelleVisionneuse() As visionneuse
         Dim v As New visionneuse()
         Assert.True(v.InitializeGraphics())
         Return v

@@ -5,12 +5,6 @@
 ''' </summary>
 Public Class PlanTests
 
-    Private Function Piece(ByVal menu As Func(Of Plan_3D.Form1, ToolStripMenuItem)) As Plan_3D.Form1
-        Dim f As Plan_3D.Form1 = Principale()
-        menu(f).PerformClick()
-        Return f
-    End Function
-
     <Fact>
     Public Sub Demarrage_OuvreLaFenetreEtSaGrille()
         Dim f As Plan_3D.Form1 = Principale()

@@ -1,5 +1,3 @@
-Imports Plan_3D.viewerdirect3d
-
 ''' <summary>
 ''' The 3D viewer on the state that the main form left, through visionneuse's own code on the
 ''' DirectX stand-in.
@@ -8,10 +6,9 @@ Public Class VisionneuseTests
 
     <Fact>
     Public Sub Cube_LesDouzeFacesSurLesPointsGlisses()
-        Dim f As Plan_3D.Form1 = Principale()
-        f.InitialiserPièce1ToolStripMenuItem.PerformClick()
+        Dim f As Plan_3D.Form1 = Piece(Function(p) p.InitialiserPièce1ToolStripMenuItem)
         Glisser(f, 200, 200, 240, 180)
-        Using v As visionneuse = Visionneuse()
+        Using v As visionneuse = NouvelleVisionneuse()
             Assert.Equal(12, Champ(v, "nbretri"))
             Dim d() As Microsoft.DirectX.Direct3D.CustomVertex.PositionNormalColored = Sommets(v)
             For t As Integer = 0 To 11
@@ -28,11 +25,10 @@ Public Class VisionneuseTests
 
     <Fact>
     Public Sub AxeEpaule_DeuxCylindresDuRayonEtDuCentreGlisses()
-        Dim f As Plan_3D.Form1 = Principale()
-        f.Pièce2ToolStripMenuItem.PerformClick()
+        Dim f As Plan_3D.Form1 = Piece(Function(p) p.Pièce2ToolStripMenuItem)
         ' 1 en (-0.1, 0.1) : rayon (0.1 + 0.5) / 2 = 0.3, centre 0.3 - 0.5 = -0.2
         Glisser(f, 100, 300, 90, 310)
-        Using v As visionneuse = Visionneuse()
+        Using v As visionneuse = NouvelleVisionneuse()
             Assert.Equal(488, Champ(v, "nbretri"))
             Dim d() As Microsoft.DirectX.Direct3D.CustomVertex.PositionNormalColored = Sommets(v)
             Egaux({-0.1, -0.1, 0, 0.5}, d(0).X, d(0).Y, d(0).Z, d(2).X)
@@ -46,13 +42,12 @@ Public Class VisionneuseTests
 
     <Fact>
     Public Sub Fourche_LeMaillageSuitLesPointes()
-        Dim f As Plan_3D.Form1 = Principale()
-        f.Pièce3ToolStripMenuItem.PerformClick()
+        Dim f As Plan_3D.Form1 = Piece(Function(p) p.Pièce3ToolStripMenuItem)
         Glisser(f, 120, 79, 140, 100)
         Glisser(f, 416, 388, 430, 388)
         Dim fichier As String = IO.Path.Combine(Plan_3D.My.MyProject.Application.Info.DirectoryPath, "fourche.asc")
         Dim nbFaces As Integer = IO.File.ReadAllLines(fichier).Count(Function(l) l.EndsWith(",-1,"))
-        Using v As visionneuse = Visionneuse()
+        Using v As visionneuse = NouvelleVisionneuse()
             Assert.Equal(nbFaces, Champ(v, "nbretri"))
             Dim d = Sommets(v).Take(nbFaces * 3).ToArray()
             Dim p1 As Plan_3D.Form1.coord = f.Point(1)
@@ -67,9 +62,8 @@ Public Class VisionneuseTests
 
     <Fact>
     Public Sub Visionneuse_RelitLaPieceToutesLes30Images()
-        Dim f As Plan_3D.Form1 = Principale()
-        f.InitialiserPièce1ToolStripMenuItem.PerformClick()
-        Using v As visionneuse = Visionneuse()
+        Dim f As Plan_3D.Form1 = Piece(Function(p) p.InitialiserPièce1ToolStripMenuItem)
+        Using v As visionneuse = NouvelleVisionneuse()
             ' La face 4 finit sur le coin 7, glissé après l'ouverture
             Glisser(f, 200, 200, 240, 180)
             For image As Integer = 1 To 29
@@ -83,9 +77,8 @@ Public Class VisionneuseTests
 
     <Fact>
     Public Sub Visionneuse_ClavierEtSouris()
-        Dim f As Plan_3D.Form1 = Principale()
-        f.InitialiserPièce1ToolStripMenuItem.PerformClick()
-        Using v As visionneuse = Visionneuse()
+        Dim f As Plan_3D.Form1 = Piece(Function(p) p.InitialiserPièce1ToolStripMenuItem)
+        Using v As visionneuse = NouvelleVisionneuse()
             Dim touches As String = "zwsqSQZW"
             Dim champs() As String = {"anglesourisbeta", "anglesourisbeta", "anglesourisalpha", "anglesourisalpha",
                                       "anglesourisalpha", "anglesourisalpha", "zoommanu", "zoommanu"}
@@ -122,8 +115,7 @@ Public Class VisionneuseTests
 
     <Fact>
     Public Sub VoirLe3D_OuvreLaVisionneuseQueEchapFerme()
-        Dim f As Plan_3D.Form1 = Principale()
-        f.InitialiserPièce1ToolStripMenuItem.PerformClick()
+        Dim f As Plan_3D.Form1 = Piece(Function(p) p.InitialiserPièce1ToolStripMenuItem)
         Dim ouverte As visionneuse = Nothing
         Dim fermee As Boolean
         Using minuterie As New Timer With {.Interval = 300}
