@@ -212,22 +212,11 @@ Namespace Microsoft.DirectX.Direct3D
         End Sub
     End Class
 
-    Public Class Lights
-        Private ReadOnly liste As New Dictionary(Of Integer, Light)
-
-        Default Public ReadOnly Property Item(ByVal index As Integer) As Light
-            Get
-                If Not liste.ContainsKey(index) Then liste(index) = New Light()
-                Return liste(index)
-            End Get
-        End Property
-    End Class
-
     Public Class Device
         Public Event DeviceReset As EventHandler
         Public ReadOnly RenderState As New RenderStates()
         Public ReadOnly Transform As New Transforms()
-        Public ReadOnly Lights As New Lights()
+        Public ReadOnly Lights() As Light = {New Light(), New Light(), New Light(), New Light(), New Light(), New Light(), New Light(), New Light()}
         Public VertexFormat As VertexFormats
 
         Public Sub New(ByVal adapter As Integer, ByVal deviceType As DeviceType, ByVal renderWindow As System.Windows.Forms.Control, ByVal behaviorFlags As CreateFlags, ByVal presentationParameters As PresentParameters)
