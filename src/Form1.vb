@@ -297,7 +297,7 @@ Public Class Form1
         ' Everything is drawn into an off-screen buffer and shown once by Render. This keeps the
         ' full redraw on every mouse move and Paint free of flicker.
         gc = BufferedGraphicsManager.Current
-        buffer = gc.Allocate(CreateGraphics(), DisplayRectangle)
+        buffer = gc.Allocate(g, DisplayRectangle)
 
         buffer.Graphics.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
         buffer.Graphics.Clear(Color.White)
@@ -329,7 +329,9 @@ Public Class Form1
             Dim pts_gche() As Point
             Dim pts_drte() As Point
 
-            buffer.Graphics.DrawImage(My.Resources.fourche, 100, 0)
+            Dim image As Bitmap = My.Resources.fourche
+            buffer.Graphics.DrawImage(image, 100, 0)
+            image.Dispose()
 
 
             x1 = CInt(Point(1).x * 0.455 + 120)
@@ -661,6 +663,9 @@ Public Class Form1
         End If
 
         buffer.Render()
+        buffer.Dispose()
+        g.Dispose()
+        pt.Dispose()
 
     End Sub
 

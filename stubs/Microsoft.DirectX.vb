@@ -1,8 +1,9 @@
 ' Stand-in for Managed DirectX 9 (Microsoft.DirectX and Microsoft.DirectX.Direct3D), a Windows
 ' renderer that no package registry serves and that cannot run here. It holds only the members
 ' that viewerdirect3d/visionneuse.vb calls. Vector3 and Matrix compute for real; VertexBuffer
-' keeps a real array of its vertices; the device accepts every call and draws nothing, so the
-' viewer window stays blank. No device is lost here, so DeviceReset and Created are never raised.
+' keeps a real array of its vertices until it is disposed; the device accepts every call and
+' draws nothing, so the viewer window stays blank. No device is lost here, so DeviceReset and
+' Created are never raised.
 
 Namespace Microsoft.DirectX
 
@@ -243,17 +244,22 @@ Namespace Microsoft.DirectX.Direct3D
 
     Public Class VertexBuffer
         Public Event Created As EventHandler
-        Private ReadOnly sommets As Array
+        Private sommets As Array
 
         Public Sub New(ByVal typeVertexType As Type, ByVal numVerts As Integer, ByVal device As Device, ByVal usage As Usage, ByVal vertexFormat As VertexFormats, ByVal pool As Pool)
             sommets = Array.CreateInstance(typeVertexType, numVerts)
         End Sub
 
         Public Function Lock(ByVal offsetToLock As Integer, ByVal flags As LockFlags) As Array
+            If sommets Is Nothing Then Throw New ObjectDisposedException("VertexBuffer")
             Return sommets
         End Function
 
         Public Sub Unlock()
+        End Sub
+
+        Public Sub Dispose()
+            sommets = Nothing
         End Sub
     End Class
 

@@ -504,7 +504,8 @@ Public Class visionneuse
         ' Form1.Point.
         If Form1.numPiece = 1 Then
             ' The body advances nbretri once and Next advances it again, so each pass emits two
-            ' faces. With an even NbFace, nbretri ends equal to NbFace.
+            ' faces. With an odd NbFace, the last pass stops after its first face, so nbretri ends
+            ' equal to NbFace.
             For nbretri = 0 To Form1.NbFace - 1
                 couleurs2 = Color.Violet.ToArgb
                 data(nbretri * 3).X = Form1.Point(Form1.Face(nbretri + 1).indexPt1).x
@@ -530,6 +531,7 @@ Public Class visionneuse
                 data(nbretri * 3 + 1).Normal = New Vector3(Math.Abs(u), Math.Abs(v), Math.Abs(w))
                 data(nbretri * 3 + 2).Normal = New Vector3(Math.Abs(u), Math.Abs(v), Math.Abs(w))
                 nbretri = nbretri + 1
+                If nbretri = Form1.NbFace Then Exit For
 
                 data(nbretri * 3).X = Form1.Point(Form1.Face(nbretri + 1).indexPt1).x
                 data(nbretri * 3).Y = -Form1.Point(Form1.Face(nbretri + 1).indexPt1).y
@@ -598,6 +600,7 @@ Public Class visionneuse
         ' Every 30th frame, the geometry is rebuilt from Form1, so changes made on the main screen
         ' appear without reopening the viewer.
         If CptMajVerts = 30 Then
+            vertexBuffer.Dispose()
             vertexBuffer = New Vertexbuffer(GetType(Microsoft.DirectX.Direct3D.CustomVertex.PositionNormalColored), 100000, _
                                                device, 0, Microsoft.DirectX.Direct3D.CustomVertex.PositionNormalColored.Format, _
                                                Microsoft.DirectX.Direct3D.Pool.Default)

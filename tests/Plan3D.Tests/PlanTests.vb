@@ -28,6 +28,12 @@ Public Class PlanTests
         Dim e As Bitmap = Ecran(f)
         Assert.True(Trace(e, 150, 300))
         Assert.True(Trace(e, 450, 300))
+        ' Chaque mouvement redessine tout : 300 dessins ne gardent pas leurs tampons de 1,3 Mo
+        Dim avant As Long = Process.GetCurrentProcess().WorkingSet64
+        For k As Integer = 1 To 300
+            Souris(f, "MouseMove", 300, 400)
+        Next
+        Assert.InRange(Process.GetCurrentProcess().WorkingSet64 - avant, Long.MinValue, 20 * 1048576)
     End Sub
 
     <Fact>

@@ -21,6 +21,11 @@ Public Class VisionneuseTests
             Next
             Egaux({1.4, 1.2, 0}, d(11).X, d(11).Y, d(11).Z)
         End Using
+        ' Un nombre impair de faces : la dernière passe ne lit pas la face d'après
+        f.NbFace = 11
+        Using v As visionneuse = NouvelleVisionneuse()
+            Assert.Equal(11, Champ(v, "nbretri"))
+        End Using
     End Sub
 
     <Fact>
@@ -66,12 +71,15 @@ Public Class VisionneuseTests
         Using v As visionneuse = NouvelleVisionneuse()
             ' La face 4 finit sur le coin 7, glissé après l'ouverture
             Glisser(f, 200, 200, 240, 180)
+            Dim ancien As VertexBuffer = Champ(v, "vertexBuffer")
             For image As Integer = 1 To 29
                 Appeler(v, "Render")
             Next
             Assert.Equal(1, Sommets(v)(11).X)
             Appeler(v, "Render")
             Assert.Equal(1.4, Sommets(v)(11).X, 4)
+            ' Le tampon remplacé est libéré
+            Assert.Throws(Of ObjectDisposedException)(Function() ancien.Lock(0, LockFlags.None))
         End Using
     End Sub
 
