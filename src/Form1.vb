@@ -51,7 +51,6 @@ Public Class Form1
     ''' </summary>
     Sub ChargementPiece2()
         ' Plateau épaulé. A partir de 0
-        Dim indexTrait As Integer
         NbTrait = 8
 
 
@@ -289,7 +288,6 @@ Public Class Form1
 
         Dim i, x1, y1, x2, y2 As Object
         Dim pt As Pen
-        Dim pos As Point = New Point(0, 0)
 
         Dim buffer As BufferedGraphics
         Dim gc As BufferedGraphicsContext
@@ -327,7 +325,6 @@ Public Class Form1
             Dim p1, p2, p3 As Point
             Dim pts() As Point
             Dim pts_gche() As Point
-            Dim pts_drte() As Point
 
             Dim image As Bitmap = My.Resources.fourche
             buffer.Graphics.DrawImage(image, 100, 0)
@@ -441,7 +438,6 @@ Public Class Form1
             Dim pts2() As Point
             Dim pts3() As Point
             Dim pts4() As Point
-            Dim pts5() As Point
 
             ' The white quads are filled after the edge loop to hide edges behind visible faces.
             ' The outline lines drawn after them must stay last to remain visible. Changing this
@@ -483,13 +479,6 @@ Public Class Form1
             p4 = New Point((Point(8).x * 100) + posFace.x, (Point(8).y * 100) + posFace.y)
             pts4 = New Point() {p3, p4, p1, p2}
             buffer.Graphics.FillPolygon(Brushes.White, pts4)
-
-
-            p1 = New Point((Point(5).x * 100) + posFace.x, (Point(5).y * 100) + posFace.y)
-            p2 = New Point((Point(6).x * 100) + posFace.x, (Point(6).y * 100) + posFace.y)
-            p3 = New Point((Point(7).x * 100) + posFace.x, (Point(7).y * 100) + posFace.y)
-            p4 = New Point((Point(8).x * 100) + posFace.x, (Point(8).y * 100) + posFace.y)
-            pts5 = New Point() {p3, p4, p1, p2}
 
 
             ' Redraws the outer front edges that the fills covered.
@@ -850,7 +839,6 @@ Public Class Form1
             If Point(1).x > (Point(3).x - 0.1) Then Point(1).x = Point(3).x - 0.1
             If Point(2).x > (Point(3).x - 0.1) Then Point(2).x = Point(3).x - 0.1
 
-            If Point(1).x > (Point(3).x - 0.1) Then Point(1).x = Point(3).x - 0.1
             If Point(3).x > (Point(7).x - 0.1) Then Point(3).x = Point(7).x - 0.1
             If Point(4).x > (Point(7).x - 0.1) Then Point(4).x = Point(7).x - 0.1
             If Point(5).x > (Point(7).x - 0.1) Then Point(5).x = Point(7).x - 0.1
@@ -902,7 +890,6 @@ Public Class Form1
     ''' </summary>
     Sub ChargementPiece3()
         ' Plateau percé. La pièce se déplacera en vue de dessous. A partir de 0
-        Dim indexTrait As Integer
 
         Nbpoint = 2
 
