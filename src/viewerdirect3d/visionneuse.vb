@@ -10,11 +10,11 @@ Namespace viewerdirect3d
 Public Class visionneuse
 
 #Region "déclaration des variables"
-    Dim device As microsoft.directX.direct3d.device = Nothing
+    Dim device As Microsoft.DirectX.Direct3D.Device = Nothing
     'Objet device (Microsoft.DirectX.Direct3D)
     'Our rendering device
-    Dim vertexBuffer As microsoft.directX.direct3d.vertexbuffer = Nothing
-    Dim texture As microsoft.directx.direct3D.texture = Nothing
+    Dim vertexBuffer As Microsoft.DirectX.Direct3D.VertexBuffer = Nothing
+    Dim texture As Microsoft.DirectX.Direct3D.Texture = Nothing
     Dim presentParams As New Microsoft.DirectX.Direct3D.PresentParameters()
     Dim pause As Boolean = False
     ''' <summary>
@@ -89,8 +89,8 @@ Public Class visionneuse
 
 
             ' The device already exists here, so creation and reset setup are run by hand once.
-            OnCreateDevice(Me.Device, Nothing)
-            OnResetDevice(Device, Nothing)
+            OnCreateDevice(Me.device, Nothing)
+            OnResetDevice(device, Nothing)
             pause = False
             Return True
         Catch e As DirectXException
@@ -105,14 +105,14 @@ Public Class visionneuse
     Public Sub OnCreateDevice(ByVal sender As Object, ByVal e As EventArgs)
         Dim device As Microsoft.DirectX.Direct3D.Device = sender
         'Create our vertexbuffer
-        vertexBuffer = New Vertexbuffer(GetType(Microsoft.DirectX.Direct3D.CustomVertex.PositionNormalColored), 100000, _
+        vertexBuffer = New VertexBuffer(GetType(Microsoft.DirectX.Direct3D.CustomVertex.PositionNormalColored), 100000, _
                                             device, 0, Microsoft.DirectX.Direct3D.CustomVertex.PositionNormalColored.Format, _
                                             Microsoft.DirectX.Direct3D.Pool.Default)
 
         'Add an event handler for the created event.
         AddHandler vertexBuffer.Created, AddressOf Me.OnCreateVertexBuffer
         'Call the vertex buffer event handler ourselves, don't wait for a reset call.
-        OnCreateVertexBuffer(VertexBuffer, Nothing)
+        OnCreateVertexBuffer(vertexBuffer, Nothing)
 
         zoommanuinit = -5
         zoommanu = -5
@@ -160,7 +160,7 @@ Public Class visionneuse
         Dim i As Object
         Dim vertexBuffer As Microsoft.DirectX.Direct3D.VertexBuffer = sender
 
-        Dim data() As Microsoft.directx.direct3d.CustomVertex.PositionNormalColored
+        Dim data() As Microsoft.DirectX.Direct3D.CustomVertex.PositionNormalColored
         ' The whole buffer stays locked until Unlock at the end. Drawing before that point would
         ' fail.
         data = vertexBuffer.Lock(0, Microsoft.DirectX.Direct3D.LockFlags.None)
@@ -590,7 +590,7 @@ Public Class visionneuse
         End If
 
         'Clear the backbuffer
-        Device.Clear(ClearFlags.Target Or ClearFlags.ZBuffer, Color.WhiteSmoke, 1, 0)
+        device.Clear(ClearFlags.Target Or ClearFlags.ZBuffer, Color.WhiteSmoke, 1, 0)
         device.BeginScene()
 
         ' Lights are reapplied every frame, so a change in SetupLights shows up on the next frame.
@@ -601,7 +601,7 @@ Public Class visionneuse
         ' appear without reopening the viewer.
         If CptMajVerts = 30 Then
             vertexBuffer.Dispose()
-            vertexBuffer = New Vertexbuffer(GetType(Microsoft.DirectX.Direct3D.CustomVertex.PositionNormalColored), 100000, _
+            vertexBuffer = New VertexBuffer(GetType(Microsoft.DirectX.Direct3D.CustomVertex.PositionNormalColored), 100000, _
                                                device, 0, Microsoft.DirectX.Direct3D.CustomVertex.PositionNormalColored.Format, _
                                                Microsoft.DirectX.Direct3D.Pool.Default)
 
@@ -611,8 +611,8 @@ Public Class visionneuse
             OnCreateVertexBuffer(vertexBuffer, Nothing)
             CptMajVerts = 0
         End If
-        Device.SetStreamSource(0, vertexBuffer, 0)
-        Device.VertexFormat = Microsoft.directx.Direct3d.CustomVertex.PositionNormalColored.Format 'format du type de vertex
+        device.SetStreamSource(0, vertexBuffer, 0)
+        device.VertexFormat = Microsoft.DirectX.Direct3D.CustomVertex.PositionNormalColored.Format 'format du type de vertex
         ' Draws nbretri triangles starting at vertex 0. Any stale vertices past that count are
         ' ignored.
         device.DrawPrimitives(Microsoft.DirectX.Direct3D.PrimitiveType.TriangleList, 0, nbretri)
