@@ -185,34 +185,34 @@ Public Class visionneuse
             Dim fourcheZ(10000) As String
             Dim lignefourche As String
             Dim LInstr1 As Single
-            Dim Lbackthrowvar As Single
+            Dim LLen1 As Single
             coord_fourche_fileName = My.Application.Info.DirectoryPath & "\fourche.asc"
             ' Two passes over the same file through handle 1: vertices first, then faces. This
             ' lets a face refer to any vertex line, even one that comes later.
             FileOpen(1, coord_fourche_fileName, OpenMode.Input)
             Do While Not EOF(1)
                 lignefourche = LineInput(1)
-                Lbackthrowvar = Len(lignefourche)
+                LLen1 = Len(lignefourche)
                 ' Drops everything up to and including the first space.
                 LInstr1 = InStr(lignefourche, " ")
-                lignefourche = Strings.Right(lignefourche, Lbackthrowvar - LInstr1)
-                Lbackthrowvar = Len(lignefourche)
+                lignefourche = Strings.Right(lignefourche, LLen1 - LInstr1)
+                LLen1 = Len(lignefourche)
                 'Optimisation creux de fourche
                 If Strings.Right(lignefourche, 4) <> ",-1," Then
                     LInstr1 = InStr(lignefourche, " ")
                     ' The slice keeps its trailing space, so X and Y strings end in a space before
                     ' conversion.
                     fourcheX(i1) = Strings.Left(lignefourche, LInstr1)
-                    lignefourche = Strings.Right(lignefourche, Lbackthrowvar - LInstr1)
-                    Lbackthrowvar = Len(lignefourche)
+                    lignefourche = Strings.Right(lignefourche, LLen1 - LInstr1)
+                    LLen1 = Len(lignefourche)
                     LInstr1 = InStr(lignefourche, " ")
                     fourcheY(i1) = Strings.Left(lignefourche, LInstr1)
-                    lignefourche = Strings.Right(lignefourche, Lbackthrowvar - LInstr1)
-                    Lbackthrowvar = Len(lignefourche)
-                    Lbackthrowvar = Len(lignefourche)
+                    lignefourche = Strings.Right(lignefourche, LLen1 - LInstr1)
+                    LLen1 = Len(lignefourche)
+                    LLen1 = Len(lignefourche)
                     ' The last character of the line is dropped, so a vertex line must end with
                     ' exactly one extra character after Z.
-                    fourcheZ(i1) = Strings.Left(lignefourche, Lbackthrowvar - 1)
+                    fourcheZ(i1) = Strings.Left(lignefourche, LLen1 - 1)
                     ' An exact X of 0, 18.9986, 650 or 631.001 moves that vertex onto
                     ' Form1.Point(1) or Point(2), plus or minus the offset shown, so the fork
                     ' follows the main screen's points.
@@ -251,34 +251,34 @@ Public Class visionneuse
 
             '*************EVACUATION DE LA FOURCHE                             *************                
             '*******************************************************
-            Dim LINE_INPUT_ as String
+            Dim lignecoord As String
             Dim numA As Object
             Dim numB As Object
             Dim numC As Object
             Dim LInstrcoord As Single
-            Dim Lbackthrowvarcoord As Single
+            Dim LLencoord As Single
             FileOpen(1, coord_fourche_fileName, OpenMode.Input)
             couleurs2 = Color.Violet.ToArgb
             Do While Not EOF(1)
-                LINE_INPUT_ = LineInput(1)
+                lignecoord = LineInput(1)
 
-                Lbackthrowvarcoord = Len(LINE_INPUT_)
-                LInstrcoord = InStr(LINE_INPUT_, " ")
-                LINE_INPUT_ = Strings.Right(LINE_INPUT_, Lbackthrowvarcoord - LInstrcoord)
-                Lbackthrowvarcoord = Len(LINE_INPUT_)
+                LLencoord = Len(lignecoord)
+                LInstrcoord = InStr(lignecoord, " ")
+                lignecoord = Strings.Right(lignecoord, LLencoord - LInstrcoord)
+                LLencoord = Len(lignecoord)
                 'Optimisation creux de fourche
-                If Strings.Right(LINE_INPUT_, 4) = ",-1," Then
-                    LInstrcoord = InStr(LINE_INPUT_, ",")
-                    numA = Strings.Left(LINE_INPUT_, LInstrcoord - 1)
-                    LINE_INPUT_ = Strings.Right(LINE_INPUT_, Lbackthrowvarcoord - LInstrcoord)
-                    LInstrcoord = InStr(LINE_INPUT_, ",")
-                    Lbackthrowvarcoord = Len(LINE_INPUT_)
-                    numB = Strings.Left(LINE_INPUT_, LInstrcoord - 1)
-                    LINE_INPUT_ = Strings.Right(LINE_INPUT_, Lbackthrowvarcoord - LInstrcoord)
-                    LInstrcoord = InStr(LINE_INPUT_, ",")
-                    Lbackthrowvarcoord = Len(LINE_INPUT_)
+                If Strings.Right(lignecoord, 4) = ",-1," Then
+                    LInstrcoord = InStr(lignecoord, ",")
+                    numA = Strings.Left(lignecoord, LInstrcoord - 1)
+                    lignecoord = Strings.Right(lignecoord, LLencoord - LInstrcoord)
+                    LInstrcoord = InStr(lignecoord, ",")
+                    LLencoord = Len(lignecoord)
+                    numB = Strings.Left(lignecoord, LInstrcoord - 1)
+                    lignecoord = Strings.Right(lignecoord, LLencoord - LInstrcoord)
+                    LInstrcoord = InStr(lignecoord, ",")
+                    LLencoord = Len(lignecoord)
 
-                    numC = Strings.Left(LINE_INPUT_, LInstrcoord - 1)
+                    numC = Strings.Left(lignecoord, LInstrcoord - 1)
                     ' The index strings are converted to integers when used as array subscripts.
                     ' An index beyond the vertices read gives an empty coordinate.
                     data(nbretri * 3).X = fourcheX(numA)
@@ -750,7 +750,7 @@ Public Class visionneuse
     ''' <summary>
     ''' The press point is stored for every button, because both pan and zoom measure from it.
     ''' </summary>
-    Private Sub Textures_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseDown
+    Private Sub visionneuse_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseDown
         dplctxinit = e.X
         dplctyinit = e.Y
         If e.Button = MouseButtons.Left Then
@@ -767,7 +767,7 @@ Public Class visionneuse
 
     End Sub
 
-    Private Sub Textures_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseMove
+    Private Sub visionneuse_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseMove
         If clicencours = True Then
             ' Example: zoommanu = -5 and a drag 170 px to the right give dplctx = 170 × -5 / 850 =
             ' -1.0. X uses the signed zoom, while Y uses its absolute value.
@@ -790,7 +790,7 @@ Public Class visionneuse
         End If
     End Sub
 
-    Private Sub Textures_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseUp
+    Private Sub visionneuse_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseUp
         If e.Button = MouseButtons.Left Then
             clicencours = False
         End If
