@@ -209,7 +209,6 @@ Public Class visionneuse
                     fourcheY(i1) = Strings.Left(lignefourche, LInstr1)
                     lignefourche = Strings.Right(lignefourche, LLen1 - LInstr1)
                     LLen1 = Len(lignefourche)
-                    LLen1 = Len(lignefourche)
                     ' The last character of the line is dropped, so a vertex line must end with
                     ' exactly one extra character after Z.
                     fourcheZ(i1) = Strings.Left(lignefourche, LLen1 - 1)
@@ -671,14 +670,12 @@ Public Class visionneuse
     Private Sub SetupLights()
         Dim col As Color = Color.White
         Dim material As Microsoft.DirectX.Direct3D.Material
-        Dim lightIndex As Integer
         material = New Microsoft.DirectX.Direct3D.Material()
         material.Diffuse = col
         material.Ambient = col
         material.Specular = col
 
         'Set up a directional light
-        lightIndex = 0
         device.Lights(0).Type = Microsoft.DirectX.Direct3D.LightType.Directional
         device.Lights(0).Diffuse = Color.White
         'On direction able light, we must manually direct the direction
